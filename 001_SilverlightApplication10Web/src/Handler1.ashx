@@ -1,0 +1,1 @@
+<%@ WebHandler Language="VB" Class="SilverlightApplication10.Web.Handler1" %>
