@@ -4,14 +4,14 @@ set -eu
 root=$(cd "$(dirname "$0")" && pwd)
 site=$root/001_SilverlightApplication10Web
 run=${RUN_DIR:-/tmp/photo-site}
-export TMPDIR=$run/tmp PATH=$root/stubs:$PATH
+export PATH=$root/stubs:$PATH
 
 build() { dotnet build "$root/tests/Tests.vbproj" -nologo -v q; }
 
 sql() { mariadb --socket="$run/db.sock" "$@"; }
 
 start_site() {
-    mkdir -p "$TMPDIR"
+    mkdir -p "$run/tmp"
     [ -d "$run/db" ] || mariadb-install-db --user=root --datadir="$run/db" > "$run/mariadb-install.log"
     mariadbd --user=root --datadir="$run/db" --socket="$run/db.sock" --port=3306 --bind-address=127.0.0.1 \
         --skip-log-bin --old-mode=UTF8_IS_UTF8MB3,NO_NULL_COLLATION_IDS > "$run/mariadb.log" 2>&1 &
@@ -20,7 +20,7 @@ start_site() {
     sql -e "CREATE DATABASE IF NOT EXISTS photo; CREATE USER IF NOT EXISTS photo@'127.0.0.1' IDENTIFIED BY 'photo';
             GRANT ALL ON photo.* TO photo@'127.0.0.1';"
     sql photo < "$site/Photos.sql"
-    fastcgi-mono-server4 /applications=/:"$site/src" /socket=tcp:127.0.0.1:9386 > "$run/fastcgi.log" 2>&1 &
+    TMPDIR=$run/tmp fastcgi-mono-server4 /applications=/:"$site/src" /socket=tcp:127.0.0.1:9386 > "$run/fastcgi.log" 2>&1 &
     echo $! >> "$run/pids"
     nginx -p "$run" -e error.log -c "$site/nginx.conf"
     for _ in $(seq 120); do curl -sf http://localhost:2386/Default.aspx > /dev/null && return; sleep 1; done
