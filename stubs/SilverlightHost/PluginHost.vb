@@ -20,7 +20,11 @@ Public Class PluginHost
         Dim host As New PluginHost(If(args.Length > 0, args(0), "SilverlightApplication10.App, SilverlightApplication10"))
         Dim line = Console.ReadLine()
         Do While line IsNot Nothing
-            host.Send(line)
+            Try
+                host.Send(line)
+            Catch ex As ArgumentException
+                Console.WriteLine(ex.Message)
+            End Try
             line = Console.ReadLine()
         Loop
         host.Send("show")
