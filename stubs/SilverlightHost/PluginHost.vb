@@ -15,6 +15,8 @@ Imports System.Windows.Media.Imaging
 
 Public Class PluginHost
     Public ReadOnly App As Application
+    ' Completions of the client's network calls, delivered between a person's inputs.
+    Friend Shared ReadOnly Arrived As New Concurrent.ConcurrentQueue(Of Action)
 
     Public Shared Sub Main(args As String())
         Dim host As New PluginHost(If(args.Length > 0, args(0), "SilverlightApplication10.App, SilverlightApplication10"))
@@ -42,6 +44,8 @@ Public Class PluginHost
 
     Public Sub Send(line As String)
         Dim w = line.Split(" "c)
+        ' wait delivers them itself, after noting what the page shows.
+        If w(0) <> "wait" Then DeliverArrived()
         Select Case w(0)
             Case "rightclick"
                 Dim e As New HtmlEventArgs With {.OffsetX = w(1), .OffsetY = w(2)}
@@ -75,7 +79,7 @@ Public Class PluginHost
                 Dim before = Show(), limit = DateTime.Now.AddSeconds(60)
                 Do While Show() = before AndAlso DateTime.Now < limit
                     Thread.Sleep(50)
-                    Pump()
+                    DeliverArrived()
                 Loop
             Case "show"
                 Console.Write(Show())
@@ -105,6 +109,13 @@ Public Class PluginHost
         Dim queued As Action = Nothing
         Do While Deployment.Current.Dispatcher.Queue.TryDequeue(queued)
             Deliver(queued)
+        Loop
+    End Sub
+
+    Private Sub DeliverArrived()
+        Dim completion As Action = Nothing
+        Do While Arrived.TryDequeue(completion)
+            Deliver(completion)
         Loop
     End Sub
 
@@ -157,10 +168,10 @@ Public Class PluginHost
     End Function
 End Class
 
-' Posts completions of the client's network calls (WebClient) to the dispatcher, as the plug-in does.
+' Brings completions of the client's network calls (WebClient) back to the page's thread, as the plug-in does.
 Friend Class DispatcherSynchronizationContext
     Inherits SynchronizationContext
     Public Overrides Sub Post(d As SendOrPostCallback, state As Object)
-        Deployment.Current.Dispatcher.BeginInvoke(d, state)
+        PluginHost.Arrived.Enqueue(Sub() d(state))
     End Sub
 End Class
