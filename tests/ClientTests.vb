@@ -23,7 +23,7 @@ Public Class ClientTests
         Directory.CreateDirectory(folder)
         Dim paths = names.Select(Function(n) Path.Combine(folder, n)).ToArray()
         For Each p In paths
-            File.WriteAllBytes(p, New Byte(99) {})
+            File.WriteAllBytes(p, New Byte() {&HFF, &HD8, &HFF}.Concat(New Byte(96) {}).ToArray())
         Next
         host.Send("click Insert")
         Console.SetIn(New StringReader(String.Join("|", paths) & vbLf))
@@ -39,7 +39,9 @@ Public Class ClientTests
 
     <Fact>
     Public Sub UnhandledErrorIsReportedToThePageScript()
-        host.Send("click Insert")
+        Dim picked = OpenPanelWith("gone.jpg")(0)
+        host.Send("select myList 0")
+        File.Delete(picked)
         host.Send("click upbutton")
         Assert.Contains("console: throw new Error(""Unhandled Error in Silverlight 2 Application ", output.ToString())
         Assert.DoesNotContain("unhandled:", output.ToString())
@@ -80,9 +82,9 @@ Public Class ClientTests
 
     <Fact>
     Public Sub PickedImagesFillTheListAndTheWheelMovesTheSelectionOverIt()
-        OpenPanelWith("a.jpg", "b.jpg", "c.jpg")
+        Dim notes = OpenPanelWith("a.jpg", "b.jpg", "c.jpg", "notes.txt")(3)
         Dim list As ListBox = host.Find("myList")
-        Assert.Equal({"a.jpg", "b.jpg", "c.jpg"}, list.Items.Select(Function(i) DirectCast(i, FileInfo).Name))
+        Assert.Equal({"a.jpg", "b.jpg", "c.jpg", "notes.txt"}, list.Items.Select(Function(i) DirectCast(i, FileInfo).Name))
         host.Send("select myList 0")
         Assert.Contains("Image myImage source=100 bytes", host.Show())
         host.Send("wheel -120")
@@ -92,8 +94,16 @@ Public Class ClientTests
         Assert.Equal(1, list.SelectedIndex)
         host.Send("wheel 120")
         Assert.Equal(0, list.SelectedIndex)
+        host.Send("scroll 3")
+        Assert.Equal(1, list.SelectedIndex)
         host.Send("leave myList")
         Assert.Equal(-1, list.SelectedIndex)
+        ' A file that is no image: its error is shown on the panel, and the file is let go.
+        File.WriteAllText(notes, "notes")
+        host.Send("select myList 3")
+        Assert.Equal("The image is not a JPEG or PNG.", DirectCast(host.Find("textBlock_msg"), TextBlock).Text)
+        File.Open(notes, FileMode.Open, FileAccess.Write, FileShare.None).Close()
+        Assert.DoesNotContain("console:", output.ToString())
     End Sub
 
     <Fact>
@@ -116,6 +126,9 @@ Public Class ClientTests
 
     <Fact>
     Public Sub UploadSendsThePictureToTheSite()
+        host.Send("click Insert")
+        host.Send("click upbutton")
+        Assert.DoesNotContain("console:", output.ToString())
         Dim name = UniqueName() & ".jpg"
         Dim local = OpenPanelWith(name)(0)
         host.Send("select myList 0")
@@ -126,10 +139,28 @@ Public Class ClientTests
         Assert.Equal("图片上传成功!", message.Text)
         Assert.Contains("MessageBox: " & name, output.ToString())
         Assert.Equal(File.ReadAllBytes(local), File.ReadAllBytes(SavedImage(name)))
+        ' When the site can't be reached, the error is shown and the picture is let go.
+        Dim site = Net.ServicePointManager.FindServicePoint(New Uri(Address))
+        site.BindIPEndPointDelegate = Function(point, remote, retries)
+                                          Throw New Net.Sockets.SocketException()
+                                      End Function
+        site.CloseConnectionGroup(Nothing)
+        Try
+            host.Send("click upbutton")
+            host.Send("wait")
+        Finally
+            site.BindIPEndPointDelegate = Nothing
+        End Try
+        Assert.Contains("ConnectFailure", message.Text)
+        File.Open(local, FileMode.Open, FileAccess.Write, FileShare.None).Close()
+        Assert.DoesNotContain("console:", output.ToString())
     End Sub
 
     <Fact>
     Public Sub SaveStoresThePhotoDetailsThroughTheDataService()
+        host.Send("click Insert")
+        host.Send("click Save")
+        Assert.DoesNotContain("console:", output.ToString())
         Dim name = UniqueName()
         OpenPanelWith("a.jpg")
         host.Send("select myList 0")

@@ -41,6 +41,10 @@ Public Class SiteTests
         Dim answer = New WebClient().UploadData(Address & "Handler1.ashx?filenamevar=" & Uri.EscapeDataString("../" & name), body)
         Assert.Equal("Hello World!", Encoding.UTF8.GetString(answer))
         Assert.Equal(body, File.ReadAllBytes(SavedImage(name)))
+        ' image/ is served by the site: a page kept there would run.
+        Dim refused = Assert.Throws(Of WebException)(Sub() Call New WebClient().UploadData(Address & "Handler1.ashx?filenamevar=" & name & ".aspx", body))
+        Assert.Equal(415, CInt(DirectCast(refused.Response, HttpWebResponse).StatusCode))
+        Assert.False(File.Exists(SavedImage(name & ".aspx")))
     End Sub
 
     <Fact>
@@ -57,7 +61,7 @@ Public Class SiteTests
 
     <Theory>
     <InlineData("GET", "Albums", 404)>
-    <InlineData("DELETE", "Photos", 501)>
+    <InlineData("DELETE", "Photos(1)", 403)>
     Public Sub DataServiceRefusesWhatItDoesNotServe(method As String, path As String, status As Integer)
         Dim request = WebRequest.Create(Address & "WebDataService1.svc/" & path)
         request.Method = method

@@ -17,16 +17,24 @@ Public Class Handler1
         Dim byte_image(4096) As Byte
         Dim int_image As Integer = 0 'int_image输入文件长度
         Dim filename As String = Path.GetFileName(context.Request("filenamevar")) 'aspx页面标记 filenamevar获取文件的名称
+        ' image/ is served by the site, so only image files are kept there; a script would run.
+        If Not {".jpg", ".jpeg", ".png", ".gif", ".bmp"}.Contains(LCase(Path.GetExtension(filename))) Then
+            context.Response.StatusCode = 415
+            Exit Sub
+        End If
         Dim outstream As FileStream = File.Create(context.Server.MapPath("image/" & filename), 4096) '创建文件以存储输入流
-        While True
-            int_image = str_image.Read(byte_image, 0, byte_image.Length)
-            If int_image <= 0 Then
-                Exit While
-            Else
-                outstream.Write(byte_image, 0, int_image)
-            End If
-        End While
-        outstream.Close()
+        Try
+            While True
+                int_image = str_image.Read(byte_image, 0, byte_image.Length)
+                If int_image <= 0 Then
+                    Exit While
+                Else
+                    outstream.Write(byte_image, 0, int_image)
+                End If
+            End While
+        Finally
+            outstream.Close()
+        End Try
         str_image.Close()
         context.Response.ContentType = "text/plain"
         context.Response.Write("Hello World!")

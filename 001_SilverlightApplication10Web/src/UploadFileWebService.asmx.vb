@@ -4,7 +4,8 @@ Public Class WebDataService1
 
     ' This method is called only once to initialize service-wide policies.
     Public Shared Sub InitializeService(ByVal config As IDataServiceConfiguration)
-        config.SetEntitySetAccessRule("*", EntitySetRights.All)
+        ' Reading and adding are what the client uses; nobody signs in, so no one may change or delete.
+        config.SetEntitySetAccessRule("*", EntitySetRights.AllRead Or EntitySetRights.WriteAppend)
     End Sub
 
 End Class

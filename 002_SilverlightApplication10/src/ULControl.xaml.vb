@@ -28,6 +28,7 @@ Partial Public Class ULControl
         HtmlPage.Document.AttachEvent("onmousewheel", AddressOf OnMouseWheel)
     End Sub
     Private Sub upbutton_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
+        If fi Is Nothing Then Exit Sub
         Dim wc As New WebClient()
         AddHandler wc.OpenWriteCompleted, AddressOf webclient_OpenWriteCompleted
         MessageBox.Show(fi.Name)
@@ -40,6 +41,11 @@ Partial Public Class ULControl
     End Sub
     Public Sub webclient_OpenWriteCompleted(ByVal sender As Object, ByVal e As OpenWriteCompletedEventArgs)
         Dim localStream As Stream = TryCast(e.UserState, Stream)
+        If e.Error IsNot Nothing Then
+            localStream.Close()
+            textBlock_msg.Text = e.Error.Message
+            Exit Sub
+        End If
         Dim remoteStream As Stream = e.Result
         ' VB array bounds are upper indexes, so this buffer holds 4097 bytes.
         Dim data As Byte() = New Byte(1024 * 4) {}
@@ -69,11 +75,16 @@ Partial Public Class ULControl
             ' first.
             fi = DirectCast(e.AddedItems(0), FileInfo)
             Dim imageStream As FileStream = fi.OpenRead()
-            Dim bmpImage As New BitmapImage()
-            bmpImage.SetSource(imageStream)
-            myImage.Source = bmpImage
-            myImage.Visibility = Windows.Visibility.Visible
-            imageStream.Close()
+            Try
+                Dim bmpImage As New BitmapImage()
+                bmpImage.SetSource(imageStream)
+                myImage.Source = bmpImage
+                myImage.Visibility = Windows.Visibility.Visible
+            Catch ex As Exception
+                textBlock_msg.Text = ex.Message
+            Finally
+                imageStream.Close()
+            End Try
         End If
     End Sub
     Private Sub SelectImageButton_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles SelectImageButton.Click
@@ -99,11 +110,13 @@ Partial Public Class ULControl
         myList.SelectedIndex = -1
     End Sub
     Private Sub OnMouseWheel(ByVal sender As Object, ByVal args As HtmlEventArgs)
+        ' The document's wheel event would bubble up to the window's handler and move twice.
+        args.StopPropagation()
         Dim delta As Double = 0
         Dim soe As ScriptObject = args.EventObject
         If soe.GetProperty("detail") <> Nothing Then
-            ' For Firefox
-            delta = CDbl(soe.GetProperty("detail"))
+            ' For Firefox, whose detail is positive downwards, unlike wheelDelta
+            delta = -CDbl(soe.GetProperty("detail"))
         ElseIf soe.GetProperty("wheelDelta") <> Nothing Then
             ' For IE and other browsers
             delta = CDbl(soe.GetProperty("wheelDelta"))
@@ -115,7 +128,7 @@ Partial Public Class ULControl
         ' The wheel only moves the selection while the pointer is over the list, and only to an
         ' index from 0 to Count-1. At either end it does nothing.
         If mouseflag = 1 AndAlso (newSelectedIndex > -1 And newSelectedIndex < myList.Items.Count) Then 'onMouse
-            myList.ScrollIntoView(Me.myList.DataContext)
+            myList.ScrollIntoView(myList.Items(newSelectedIndex))
             myList.SelectedIndex = newSelectedIndex
         End If
        
@@ -158,6 +171,7 @@ Partial Public Class ULControl
     End Sub
     Dim proxy As PhotoEntities
     Private Sub submitbutton_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles submitbutton.Click
+        If fi Is Nothing Then Exit Sub
 
         Dim photo As New Photos()
         photo.name = TextBoxName.Text
@@ -170,17 +184,18 @@ Partial Public Class ULControl
         ' /WebDataService1.svc.
         proxy = New PhotoEntities(New Uri(Application.Current.Host.Source, "../WebDataService1.svc"))
         proxy.AddToPhotos(photo)
-        proxy.BeginSaveChanges(AddressOf over, Nothing)
+        proxy.BeginSaveChanges(AddressOf over, proxy)
         textBlock_msg.Text = "正在保存到数据库..."
  
     End Sub
     Private Sub over(ByVal ar As IAsyncResult)
         Try
-            ' EndSaveChanges rethrows any save error, and its message is shown.
-            proxy.EndSaveChanges(ar)
-            textBlock_msg.Text = "完成"
+            ' EndSaveChanges rethrows any save error, and its message is shown. The callback runs on a
+            ' background thread, so the text is set on the page's thread.
+            DirectCast(ar.AsyncState, PhotoEntities).EndSaveChanges(ar)
+            Deployment.Current.Dispatcher.BeginInvoke(Sub() textBlock_msg.Text = "完成")
         Catch ex As Exception
-            textBlock_msg.Text = ex.Message.ToString()
+            Deployment.Current.Dispatcher.BeginInvoke(Sub() textBlock_msg.Text = ex.Message.ToString())
         End Try
     End Sub
 End Class

@@ -1,7 +1,8 @@
 ' Stand-in for the server side of System.Data.Services (WCF Data Services), whose Mono build only
 ' throws NotImplementedException. It serves an Entity Framework ObjectContext as an ASP.NET handler:
 ' GET /Set answers the rows as an Atom feed; POST /Set with an Atom entry (as System.Data.Services.Client
-' sends it) adds the entity, saves it and answers 201 with its Location and the saved entry.
+' sends it) adds the entity, saves it and answers 201 with its Location and the saved entry. A method
+' that the set's rights don't allow gets 403; updates and deletes that they allow get 501.
 ' The service's Shared InitializeService is called once and decides which sets are served.
 Imports System.Reflection
 Imports System.Web
@@ -56,7 +57,8 @@ Namespace System.Data.Services
                     configuration = config
                 End If
             End SyncLock
-            Dim setName = request.PathInfo.Trim("/"c)
+            ' /Set or /Set(key): the key only matters to the methods that this stand-in doesn't serve.
+            Dim setName = request.PathInfo.Trim("/"c).Split("("c)(0)
             Dim rights = EntitySetRights.None
             If Not configuration.Rules.TryGetValue(setName, rights) Then configuration.Rules.TryGetValue("*", rights)
             Dim setProperty = GetType(T).GetProperty(setName)
@@ -64,13 +66,20 @@ Namespace System.Data.Services
                 response.StatusCode = 404
                 Return
             End If
-            Dim needed = If(request.HttpMethod = "GET", EntitySetRights.ReadMultiple, If(request.HttpMethod = "POST", EntitySetRights.WriteAppend, EntitySetRights.None))
-            If needed = EntitySetRights.None Then
-                response.StatusCode = 501
-                Return
-            End If
+            Dim needed = EntitySetRights.None
+            Select Case request.HttpMethod
+                Case "GET" : needed = EntitySetRights.ReadMultiple
+                Case "POST" : needed = EntitySetRights.WriteAppend
+                Case "PUT" : needed = EntitySetRights.WriteReplace
+                Case "MERGE" : needed = EntitySetRights.WriteMerge
+                Case "DELETE" : needed = EntitySetRights.WriteDelete
+            End Select
             If (rights And needed) <> needed Then
                 response.StatusCode = 403
+                Return
+            End If
+            If needed <> EntitySetRights.ReadMultiple AndAlso needed <> EntitySetRights.WriteAppend Then
+                response.StatusCode = 501
                 Return
             End If
             Dim serviceRoot = request.Url.GetLeftPart(UriPartial.Path)

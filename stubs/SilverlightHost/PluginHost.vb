@@ -2,8 +2,11 @@
 ' RootVisual, then hands a person's input (one command a line, from standard input) to the page's
 ' elements and prints what the page shows. Commands, where NAME is an element's x:Name or the text it
 ' shows, and PANEL/NAME picks the element inside one panel:
-'   rightclick X Y | click NAME | type NAME TEXT | select NAME INDEX | wheel DELTA | enter NAME
-'   leave NAME | drag NAME DX DY | wait (until the page changes, as after a network call) | show
+'   rightclick X Y | click NAME | type NAME TEXT | select NAME INDEX | wheel DELTA | scroll DETAIL
+'   enter NAME | leave NAME | drag NAME DX DY | wait (until the page changes, as after a network call)
+'   show
+' wheel is the mousewheel event with wheelDelta (120 a notch up), scroll Firefox's DOMMouseScroll with
+' detail (3 a notch down); both go to the document, then bubble up to the window.
 Imports System.Reflection
 Imports System.Threading
 Imports System.Windows
@@ -64,10 +67,12 @@ Public Class PluginHost
             Case "select"
                 Dim target = Find(w(1))
                 Deliver(Sub() target.SelectedIndex = CInt(w(2)))
-            Case "wheel"
+            Case "wheel", "scroll"
                 Dim e As New HtmlEventArgs()
-                e.EventObject.Properties("wheelDelta") = CInt(w(1))
-                Deliver(Sub() HtmlPage.Document.Raise("onmousewheel", e))
+                e.EventObject.Properties(If(w(0) = "wheel", "wheelDelta", "detail")) = CInt(w(1))
+                Dim name = If(w(0) = "wheel", "onmousewheel", "DOMMouseScroll")
+                Deliver(Sub() HtmlPage.Document.Raise(name, e))
+                If Not e.PropagationStopped Then Deliver(Sub() HtmlPage.Window.Raise(name, e))
             Case "enter", "leave"
                 Mouse(Find(w(1)), w(0), 0, 0)
             Case "drag"
@@ -117,6 +122,7 @@ Public Class PluginHost
         Do While Arrived.TryDequeue(completion)
             Deliver(completion)
         Loop
+        Pump()
     End Sub
 
     ' What a person can reach: shown elements, matched by name or by the text they show.

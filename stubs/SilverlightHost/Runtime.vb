@@ -37,6 +37,7 @@ Namespace System.Windows
 
     Public Class DependencyObject
         Private ReadOnly values As New Dictionary(Of DependencyProperty, Object)
+        Private ReadOnly owner As Global.System.Threading.Thread = Global.System.Threading.Thread.CurrentThread
         Public Property Name As String
         Public Property Parent As DependencyObject
 
@@ -47,6 +48,11 @@ Namespace System.Windows
 
         Public Sub SetValue(dp As DependencyProperty, value As Object)
             values(dp) = value
+        End Sub
+
+        ' As in the plug-in, an element may only be changed on the thread that made it (the page's).
+        Friend Sub VerifyAccess()
+            If Global.System.Threading.Thread.CurrentThread IsNot owner Then Throw New UnauthorizedAccessException("Invalid cross-thread access.")
         End Sub
 
         ' The objects below this one in the tree: panel children, content, popup child, resources.
@@ -229,6 +235,9 @@ Namespace System.Windows.Threading
         Public Sub BeginInvoke(d As [Delegate], ParamArray args As Object())
             Queue.Enqueue(Sub() d.DynamicInvoke(args))
         End Sub
+        Public Sub BeginInvoke(a As Action)
+            Queue.Enqueue(a)
+        End Sub
     End Class
 End Namespace
 
@@ -293,7 +302,16 @@ Namespace System.Windows.Controls
 
     Public Class TextBlock
         Inherits FrameworkElement
-        Public Property Text As String = ""
+        Private _text As String = ""
+        Public Property Text As String
+            Get
+                Return _text
+            End Get
+            Set(value As String)
+                VerifyAccess()
+                _text = value
+            End Set
+        End Property
     End Class
 
     Public Class TextBox
@@ -413,13 +431,18 @@ Namespace System.Windows.Media
 End Namespace
 
 Namespace System.Windows.Media.Imaging
+    ' Like the plug-in, takes JPEG and PNG only (known by their first bytes) and refuses other data.
     Public Class BitmapImage
         Inherits ImageSource
         Friend Bytes As Byte() = {}
         Public Sub SetSource(streamSource As Stream)
             Dim copy As New MemoryStream()
             streamSource.CopyTo(copy)
-            Bytes = copy.ToArray()
+            Dim data = copy.ToArray()
+            If Not (data.Take(3).SequenceEqual(New Byte() {&HFF, &HD8, &HFF}) OrElse data.Take(4).SequenceEqual(New Byte() {&H89, &H50, &H4E, &H47})) Then
+                Throw New NotSupportedException("The image is not a JPEG or PNG.")
+            End If
+            Bytes = data
         End Sub
     End Class
 End Namespace
@@ -479,9 +502,12 @@ Namespace System.Windows.Browser
         Public Property OffsetX As Integer
         Public Property OffsetY As Integer
         Public Property EventObject As New ScriptObject()
-        Friend DefaultPrevented As Boolean
+        Friend DefaultPrevented, PropagationStopped As Boolean
         Public Sub PreventDefault()
             DefaultPrevented = True
+        End Sub
+        Public Sub StopPropagation()
+            PropagationStopped = True
         End Sub
     End Class
 
