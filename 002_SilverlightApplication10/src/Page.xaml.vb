@@ -45,18 +45,12 @@ Partial Public Class Page
 
     Private Sub OnContextMenu(ByVal sender As Object, ByVal e As HtmlEventArgs)
 
-        Dim temp_str As String = e.OffsetX.ToString()
-        Dim temp_stretch As Stretch = CInt(e.OffsetY.ToString())
-
         ' Suppresses the browser's own context menu.
         e.PreventDefault()
 
-        Call Double.Parse(temp_str)
-
         ' The menu sits 5 pixels up and left of the pointer. For example, a click at 100,40 gives
         ' a margin of 95,35.
-        Dim mm As New Thickness(Double.Parse(temp_str) - 5, Double.Parse(CInt(temp_stretch)) - 5, 0, 0)
-        popup2.Margin = mm
+        popup2.Margin = New Thickness(e.OffsetX - 5, e.OffsetY - 5, 0, 0)
         mcontrol1.Visibility = Windows.Visibility.Visible
         popup2.IsOpen = True
         popupmenu_flag = 1
@@ -74,8 +68,7 @@ Partial Public Class Page
             LayoutRoot.Children.Add(popup_t1)
             inflag = 1
         End If
-        Dim mg As New Thickness(60, 60, 20, 20)
-        popup_t1.Margin = mg
+        popup_t1.Margin = New Thickness(60, 60, 20, 20)
         popup_t1.Child = ulcontrol_t
 
         ulcontrol_t.Visibility = Windows.Visibility.Visible
