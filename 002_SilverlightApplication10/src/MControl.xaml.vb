@@ -19,34 +19,33 @@ Partial Public Class MControl
         Dim the_parent5 As FrameworkElement = DirectCast(the_parent4.Parent, FrameworkElement)
         Dim the_parent6 As FrameworkElement = DirectCast(the_parent5.Parent, FrameworkElement)
         parent_grid = DirectCast(the_parent6, Grid)
-        parent_grid = DirectCast(the_parent6, Grid)
 
-        Dim pp As New Primitives.Popup
-        Dim uu As New ULControl()
+        Dim panelPopup As New Primitives.Popup
+        Dim panel As New ULControl()
 
         Dim alphabets As String = "abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZ"
         Dim ra As Random = New Random()
-        Dim z As String = ""
+        Dim panelName As String = ""
         For index As Integer = 1 To 6
             ' Six letters drawn from the 52-character list name the new panel, so the shared
             ' storyboard can target it by name.
-            z &= alphabets.Substring(ra.Next(alphabets.Length), 1)
+            panelName &= alphabets.Substring(ra.Next(alphabets.Length), 1)
         Next
 
-        uu.Name = z
+        panel.Name = panelName
 
         ' Only this path offsets the panel by 50,50. The click path leaves it at the grid's
         ' origin.
-        pp.Margin = New Thickness(50, 50, 0, 0)
+        panelPopup.Margin = New Thickness(50, 50, 0, 0)
 
         ' The popup joins the grid's children before it opens, so the panel lives in the grid's
         ' tree.
-        parent_grid.Children.Add(pp)
+        parent_grid.Children.Add(panelPopup)
 
-        pp.Child = uu
+        panelPopup.Child = panel
 
-        pp.Visibility = Windows.Visibility.Visible
-        pp.IsOpen = True
+        panelPopup.Visibility = Windows.Visibility.Visible
+        panelPopup.IsOpen = True
 
         ' The menu hides itself once the panel is shown.
         Me.Visibility = Windows.Visibility.Collapsed
@@ -55,7 +54,7 @@ Partial Public Class MControl
         ' Stop comes first because the shared storyboard must not be retargeted while it is
         ' active.
         myStoryboard.Stop()
-        myStoryboard.SetValue(Media.Animation.Storyboard.TargetNameProperty, uu.Name)
+        myStoryboard.SetValue(Media.Animation.Storyboard.TargetNameProperty, panel.Name)
         myStoryboard.Begin()
 
     End Sub
@@ -74,32 +73,31 @@ Partial Public Class MControl
         Dim the_parent5 As FrameworkElement = DirectCast(the_parent4.Parent, FrameworkElement)
         Dim the_parent6 As FrameworkElement = DirectCast(the_parent5.Parent, FrameworkElement)
         parent_grid = DirectCast(the_parent6, Grid)
-        parent_grid = DirectCast(the_parent6, Grid)
 
-        Dim pp As New Primitives.Popup
-        Dim uu As New ULControl()
+        Dim panelPopup As New Primitives.Popup
+        Dim panel As New ULControl()
 
         Dim alphabets As String = "abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZ"
         Dim ra As Random = New Random()
-        Dim z As String = ""
+        Dim panelName As String = ""
         For index As Integer = 1 To 6
-            z &= alphabets.Substring(ra.Next(alphabets.Length), 1)
+            panelName &= alphabets.Substring(ra.Next(alphabets.Length), 1)
         Next
 
-        uu.Name = z
+        panel.Name = panelName
 
-        parent_grid.Children.Add(pp)
+        parent_grid.Children.Add(panelPopup)
 
-        pp.Child = uu
+        panelPopup.Child = panel
 
-        pp.Visibility = Windows.Visibility.Visible
-        pp.IsOpen = True
+        panelPopup.Visibility = Windows.Visibility.Visible
+        panelPopup.IsOpen = True
 
         Me.Visibility = Windows.Visibility.Collapsed
 
         Dim myStoryboard As Media.Animation.Storyboard = DirectCast(parent_grid.FindName("myStoryboard"), Media.Animation.Storyboard)
         myStoryboard.Stop()
-        myStoryboard.SetValue(Media.Animation.Storyboard.TargetNameProperty, uu.Name)
+        myStoryboard.SetValue(Media.Animation.Storyboard.TargetNameProperty, panel.Name)
         myStoryboard.Begin()
 
     End Sub
