@@ -113,18 +113,18 @@ Partial Public Class ULControl
         ' The document's wheel event would bubble up to the window's handler and move twice.
         args.StopPropagation()
         Dim delta As Double = 0
-        Dim soe As ScriptObject = args.EventObject
-        If soe.GetProperty("detail") <> Nothing Then
+        Dim eventObject As ScriptObject = args.EventObject
+        If eventObject.GetProperty("detail") <> Nothing Then
             ' For Firefox, whose detail is positive downwards, unlike wheelDelta
-            delta = -CDbl(soe.GetProperty("detail"))
-        ElseIf soe.GetProperty("wheelDelta") <> Nothing Then
+            delta = -CDbl(eventObject.GetProperty("detail"))
+        ElseIf eventObject.GetProperty("wheelDelta") <> Nothing Then
             ' For IE and other browsers
-            delta = CDbl(soe.GetProperty("wheelDelta"))
+            delta = CDbl(eventObject.GetProperty("wheelDelta"))
         End If
         ' Math.Sign reduces any wheel amount to -1, 0 or 1, so one notch moves one item. For
         ' example, a wheelDelta of 120 gives 1, which moves the selection to the previous item.
         delta = Math.Sign(delta)
-        Dim newSelectedIndex = myList.SelectedIndex - CInt((delta * 1))
+        Dim newSelectedIndex = myList.SelectedIndex - CInt(delta)
         ' The wheel only moves the selection while the pointer is over the list, and only to an
         ' index from 0 to Count-1. At either end it does nothing.
         If mouseflag = 1 AndAlso (newSelectedIndex > -1 And newSelectedIndex < myList.Items.Count) Then 'onMouse
@@ -137,32 +137,30 @@ Partial Public Class ULControl
     Dim mouseVerticalPosition As Double
     Dim mouseHorizontalPosition As Double
     Private Sub LayoutRoot_MouseLeftButtonDown(ByVal sender As System.Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles LayoutRoot.MouseLeftButtonDown
-        Dim thumbnail As Grid = DirectCast(sender, Grid)
+        Dim panelGrid As Grid = DirectCast(sender, Grid)
         mouseVerticalPosition = e.GetPosition(Nothing).Y
         mouseHorizontalPosition = e.GetPosition(Nothing).X
         isMouseCaptured = True
         ' Capture keeps mouse moves coming while the pointer leaves the grid during a drag.
-        thumbnail.CaptureMouse()
+        panelGrid.CaptureMouse()
     End Sub
     Private Sub LayoutRoot_MouseLeftButtonUp(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles LayoutRoot.MouseLeftButtonUp
-        Dim thumbnail As Grid = DirectCast(sender, Grid)
+        Dim panelGrid As Grid = DirectCast(sender, Grid)
         isMouseCaptured = False
-        thumbnail.ReleaseMouseCapture()
+        panelGrid.ReleaseMouseCapture()
         mouseVerticalPosition = -1
         mouseHorizontalPosition = -1
     End Sub
     Private Sub LayoutRoot_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles LayoutRoot.MouseMove
-        Dim thumbnail As Grid = DirectCast(sender, Grid)
+        Dim panelGrid As Grid = DirectCast(sender, Grid)
         If isMouseCaptured Then
             Dim deltaV As Double = e.GetPosition(Nothing).Y - mouseVerticalPosition
             Dim deltaH As Double = e.GetPosition(Nothing).X - mouseHorizontalPosition
             ' Thickness is a structure, so the changed copy must be written back with SetValue.
-            Dim margin As Thickness = thumbnail.GetValue(Grid.MarginProperty)
-            Dim Top As Double = deltaV + margin.Top
-            Dim Left As Double = deltaH + margin.Left
-            margin.Top = Top
-            margin.Left = Left
-            thumbnail.SetValue(Grid.MarginProperty, margin)
+            Dim margin As Thickness = panelGrid.GetValue(Grid.MarginProperty)
+            margin.Top += deltaV
+            margin.Left += deltaH
+            panelGrid.SetValue(Grid.MarginProperty, margin)
             ' Keeping the latest position means each move adds only its own offset. A pointer
             ' going from Y=100 to Y=105 raises Top by 5.
             mouseVerticalPosition = e.GetPosition(Nothing).Y
@@ -195,7 +193,7 @@ Partial Public Class ULControl
             DirectCast(ar.AsyncState, PhotoEntities).EndSaveChanges(ar)
             Deployment.Current.Dispatcher.BeginInvoke(Sub() textBlock_msg.Text = "完成")
         Catch ex As Exception
-            Deployment.Current.Dispatcher.BeginInvoke(Sub() textBlock_msg.Text = ex.Message.ToString())
+            Deployment.Current.Dispatcher.BeginInvoke(Sub() textBlock_msg.Text = ex.Message)
         End Try
     End Sub
 End Class
